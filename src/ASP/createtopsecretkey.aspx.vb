@@ -11,6 +11,7 @@ Namespace ASP
 ''' </summary>
 Public Class logins_createtopsecretkey_aspx
     Inherits Global.logins_createtopsecretkey
+    Implements System.Web.SessionState.IRequiresSessionState
 
     ''' <summary>
     ''' These are shared by all instances. The first page constructed in the application domain
@@ -1006,6 +1007,9 @@ Public Class logins_createtopsecretkey_aspx
         ' page or for controls inheriting the mode.
         Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
     End Sub
+
+    ' Mono's Control has no ValidateRequestMode: web.config turns request validation off for this path.
+    Private Property ValidateRequestMode As System.Web.UI.ValidateRequestMode
 
     Public Overrides Function GetTypeHashCode() As Integer
         Return -390581979
