@@ -347,6 +347,7 @@ Partial Public Class logins_createtopsecretkey
                     blnFoundOTP = True
 
                     Passwordstate.Authenticate.UpdateUsersHOTPCounter(Session("UserID"), intThisHOTPCounter.ToString())
+                    HOTPUserCounter.Text = intThisHOTPCounter.ToString()    ' so that the settings stored below keep the matched counter
                     Exit For
                 End If
 
