@@ -30,8 +30,10 @@ Namespace Telerik.Web.UI
 
         Public ReadOnly Property QRCodeSettings As Barcode.QRCodeSettings
             Get
-                If ViewState("QRCodeSettings") Is Nothing Then ViewState("QRCodeSettings") = New Barcode.QRCodeSettings()
-                Return CType(ViewState("QRCodeSettings"), Barcode.QRCodeSettings)
+                ' Set again on each use, so that changes made once view state is tracked are saved.
+                Dim settings As Barcode.QRCodeSettings = If(CType(ViewState("QRCodeSettings"), Barcode.QRCodeSettings), New Barcode.QRCodeSettings())
+                ViewState("QRCodeSettings") = settings
+                Return settings
             End Get
         End Property
 
