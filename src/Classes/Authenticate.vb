@@ -32,7 +32,7 @@ Namespace Passwordstate
             If strAddress = "" Then Return
 
             Using mail As New MailMessage(), client As New SmtpClient()
-                ' Mono's SmtpClient takes the host from web.config but not the delivery method.
+                ' Mono's SmtpClient does not take the delivery method and pickup folder from web.config.
                 Dim smtp As SmtpSection = ConfigurationManager.GetSection("system.net/mailSettings/smtp")
                 client.DeliveryMethod = smtp.DeliveryMethod
                 client.PickupDirectoryLocation = smtp.SpecifiedPickupDirectory.PickupDirectoryLocation
