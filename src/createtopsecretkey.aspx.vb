@@ -34,7 +34,15 @@ Partial Public Class logins_createtopsecretkey
     Protected WithEvents RequiredFieldValidator4 As System.Web.UI.WebControls.RequiredFieldValidator
     Protected WithEvents form1 As System.Web.UI.HtmlControls.HtmlForm
 
-    Public Shared Counter As Integer = 0
+    ' Timer ticks since the last failed login, kept in this page's view state so each user counts their own
+    Public Property Counter As Integer
+        Get
+            Return CInt(ViewState("Counter"))
+        End Get
+        Set(ByVal value As Integer)
+            ViewState("Counter") = value
+        End Set
+    End Property
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
