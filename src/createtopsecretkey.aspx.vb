@@ -153,7 +153,7 @@ Partial Public Class logins_createtopsecretkey
             Case "0" ' TOTP - Time-based
                 strQRCodeText = String.Format("otpauth://totp/{0}?secret={1}&period={2}", strUserName, OTPSecretKey.Text, TOTPTimeStep.Text)
             Case "1" ' HOTP - Counter-based
-                strQRCodeText = String.Format("otpauth://hotp/{0}?secret={1}&period={2}", strUserName, OTPSecretKey.Text, TOTPTimeStep.Text)
+                strQRCodeText = String.Format("otpauth://hotp/{0}?secret={1}&counter={2}&digits={3}", strUserName, OTPSecretKey.Text, HOTPUserCounter.Text, HOTPOTPDigits.Text)
             Case "2" ' Google
                 strQRCodeText = String.Format("otpauth://totp/{0}?secret={1}", strUserName, OTPSecretKey.Text)
         End Select
