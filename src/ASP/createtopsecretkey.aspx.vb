@@ -181,9 +181,9 @@ Public Class logins_createtopsecretkey_aspx
     Private Function __BuildControlRadScriptManager1() As Telerik.Web.UI.RadScriptManager
         Dim scriptManager As New Telerik.Web.UI.RadScriptManager()
         RadScriptManager1 = scriptManager
-        DirectCast(scriptManager, Control).ID = "RadScriptManager1"
+        scriptManager.ID = "RadScriptManager1"
         ' AsyncPostBackTimeout is in seconds. 3600 allows a partial postback up to one hour.
-        DirectCast(scriptManager, ScriptManager).AsyncPostBackTimeout = 3600
+        scriptManager.AsyncPostBackTimeout = 3600
         Return scriptManager
     End Function
 
@@ -381,8 +381,8 @@ Public Class logins_createtopsecretkey_aspx
     Private Function __BuildControlRadAjaxManager1() As Telerik.Web.UI.RadAjaxManager
         Dim ajaxManager As New Telerik.Web.UI.RadAjaxManager()
         RadAjaxManager1 = ajaxManager
-        DirectCast(ajaxManager, Control).ApplyStyleSheetSkin(Me)
-        DirectCast(ajaxManager, Control).ID = "RadAjaxManager1"
+        ajaxManager.ApplyStyleSheetSkin(Me)
+        ajaxManager.ID = "RadAjaxManager1"
         ' This is passed as the string attribute "3600", the same hour as the script manager's
         ' typed timeout.
         CType(ajaxManager, IAttributeAccessor).SetAttribute("AsyncPostBackTimeout", "3600")
@@ -459,7 +459,7 @@ Public Class logins_createtopsecretkey_aspx
 
     Private Function __BuildControlTimeBasedItem() As Telerik.Web.UI.RadComboBoxItem
         Dim item As New Telerik.Web.UI.RadComboBoxItem()
-        DirectCast(item, Control).ApplyStyleSheetSkin(Me)
+        item.ApplyStyleSheetSkin(Me)
         item.Text = "Time-Based"
         ' The code-behind reads the selected Value, not the Text. The values 0, 1 and 2 follow the
         ' item order, so reordering items or changing values changes what a stored selection
@@ -470,7 +470,7 @@ Public Class logins_createtopsecretkey_aspx
 
     Private Function __BuildControlCounterBasedItem() As Telerik.Web.UI.RadComboBoxItem
         Dim item As New Telerik.Web.UI.RadComboBoxItem()
-        DirectCast(item, Control).ApplyStyleSheetSkin(Me)
+        item.ApplyStyleSheetSkin(Me)
         item.Text = "Counter-Based"
         item.Value = "1"
         Return item
@@ -478,7 +478,7 @@ Public Class logins_createtopsecretkey_aspx
 
     Private Function __BuildControlAuthenticatorItem() As Telerik.Web.UI.RadComboBoxItem
         Dim item As New Telerik.Web.UI.RadComboBoxItem()
-        DirectCast(item, Control).ApplyStyleSheetSkin(Me)
+        item.ApplyStyleSheetSkin(Me)
         item.Text = "Google Authenticator compatible"
         ' Value 2 selects the authenticator-app token. Its QR code is drawn by OTPBarcode.
         item.Value = "2"
@@ -497,18 +497,18 @@ Public Class logins_createtopsecretkey_aspx
     Private Function __BuildControlOTPType() As Telerik.Web.UI.RadComboBox
         Dim comboBox As New Telerik.Web.UI.RadComboBox()
         OTPType = comboBox
-        DirectCast(comboBox, Control).ApplyStyleSheetSkin(Me)
-        DirectCast(comboBox, Control).ID = "OTPType"
-        DirectCast(comboBox, Telerik.Web.UI.RadDataBoundControl).Skin = "Metro"
+        comboBox.ApplyStyleSheetSkin(Me)
+        comboBox.ID = "OTPType"
+        comboBox.Skin = "Metro"
         ' With CausesValidation off, changing the token type posts back without running the
         ' required and digits-only validators, so the user can switch types before the other
         ' fields are filled.
-        DirectCast(comboBox, Telerik.Web.UI.ControlItemContainer).CausesValidation = False
+        comboBox.CausesValidation = False
         ' AutoPostBack makes each type change post back. The OTPType Ajax setting then refreshes
         ' only the combo box and the three settings boxes.
         comboBox.AutoPostBack = True
         ' 195px matches the width of the three settings text boxes below, so the column lines up.
-        DirectCast(comboBox, Telerik.Web.UI.RadDataBoundControl).Width = New Unit(195.0, UnitType.Pixel)
+        comboBox.Width = New Unit(195.0, UnitType.Pixel)
         comboBox.DropDownWidth = New Unit(220.0, UnitType.Pixel)
         Me.__BuildControlOTPTypeItems(comboBox.Items)
         Return comboBox
@@ -658,8 +658,8 @@ Public Class logins_createtopsecretkey_aspx
     Private Function __BuildControlOTPBarcode() As Telerik.Web.UI.RadBarcode
         Dim barcode As New Telerik.Web.UI.RadBarcode()
         OTPBarcode = barcode
-        DirectCast(barcode, Control).ApplyStyleSheetSkin(Me)
-        DirectCast(barcode, Control).ID = "OTPBarcode"
+        barcode.ApplyStyleSheetSkin(Me)
+        barcode.ID = "OTPBarcode"
         ' The 220 by 220 pixel square matches the combo box drop-down width. The negative top
         ' margin pulls it 12px closer to the line above.
         barcode.Type = Telerik.Web.UI.BarcodeType.QRCode

@@ -3,24 +3,14 @@
 
 Namespace Telerik.Web.UI
 
-    Public Class RadDataBoundControl
-        Inherits WebControl
-
-        Public Property Skin As String
-    End Class
-
-    Public Class ControlItemContainer
-        Inherits RadDataBoundControl
-
-        Public Property CausesValidation As Boolean = True
-    End Class
-
     Public Class RadComboBox
-        Inherits ControlItemContainer
+        Inherits WebControl
         Implements IPostBackDataHandler
 
         Public Event SelectedIndexChanged(ByVal sender As Object, ByVal e As RadComboBoxSelectedIndexChangedEventArgs)
 
+        Public Property Skin As String
+        Public Property CausesValidation As Boolean = True
         Public ReadOnly Property Items As New RadComboBoxItemCollection()
         Public Property AutoPostBack As Boolean
         Public Property DropDownWidth As Unit
