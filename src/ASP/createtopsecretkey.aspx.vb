@@ -219,8 +219,7 @@ Public Class logins_createtopsecretkey_aspx
     End Function
 
     Private Sub __BuildControlLoginButtonUpdatedControls(ByVal controls As Telerik.Web.UI.AjaxUpdatedControlsCollection)
-        Dim updated As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlLoginButtonStatusLabel()
-        controls.Add(updated)
+        controls.Add(Me.__BuildControlLoginButtonStatusLabel())
     End Sub
 
     Private Function __BuildControlLoginButtonAjaxSetting() As Telerik.Web.UI.AjaxSetting
@@ -276,16 +275,11 @@ Public Class logins_createtopsecretkey_aspx
     ''' here so the new key and its code appear together.
     ''' </summary>
     Private Sub __BuildControlGenerateUpdatedControls(ByVal controls As Telerik.Web.UI.AjaxUpdatedControlsCollection)
-        Dim showButton As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlGenerateShowOTPSecretButton()
-        controls.Add(showButton)
-        Dim clearButton As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlGenerateClearOTPSecretButton()
-        controls.Add(clearButton)
-        Dim generateButton As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlGenerateGenerateOTPSecretButton()
-        controls.Add(generateButton)
-        Dim secretKey As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlGenerateOTPSecretKey()
-        controls.Add(secretKey)
-        Dim qrCode As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlGenerateQRCodeDiv()
-        controls.Add(qrCode)
+        controls.Add(Me.__BuildControlGenerateShowOTPSecretButton())
+        controls.Add(Me.__BuildControlGenerateClearOTPSecretButton())
+        controls.Add(Me.__BuildControlGenerateGenerateOTPSecretButton())
+        controls.Add(Me.__BuildControlGenerateOTPSecretKey())
+        controls.Add(Me.__BuildControlGenerateQRCodeDiv())
     End Sub
 
     Private Function __BuildControlGenerateAjaxSetting() As Telerik.Web.UI.AjaxSetting
@@ -328,14 +322,10 @@ Public Class logins_createtopsecretkey_aspx
     ''' on a type change must be listed here, or the browser keeps its old markup.
     ''' </summary>
     Private Sub __BuildControlTypeUpdatedControls(ByVal controls As Telerik.Web.UI.AjaxUpdatedControlsCollection)
-        Dim otpType As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlTypeOTPType()
-        controls.Add(otpType)
-        Dim timeStep As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlTypeTOTPTimeStep()
-        controls.Add(timeStep)
-        Dim userCounter As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlTypeHOTPUserCounter()
-        controls.Add(userCounter)
-        Dim digits As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlTypeHOTPOTPDigits()
-        controls.Add(digits)
+        controls.Add(Me.__BuildControlTypeOTPType())
+        controls.Add(Me.__BuildControlTypeTOTPTimeStep())
+        controls.Add(Me.__BuildControlTypeHOTPUserCounter())
+        controls.Add(Me.__BuildControlTypeHOTPOTPDigits())
     End Sub
 
     Private Function __BuildControlTypeAjaxSetting() As Telerik.Web.UI.AjaxSetting
@@ -352,8 +342,7 @@ Public Class logins_createtopsecretkey_aspx
     End Function
 
     Private Sub __BuildControlTimerUpdatedControls(ByVal controls As Telerik.Web.UI.AjaxUpdatedControlsCollection)
-        Dim updated As Telerik.Web.UI.AjaxUpdatedControl = Me.__BuildControlTimerStatusLabel()
-        controls.Add(updated)
+        controls.Add(Me.__BuildControlTimerStatusLabel())
     End Sub
 
     Private Function __BuildControlTimerAjaxSetting() As Telerik.Web.UI.AjaxSetting
@@ -368,14 +357,10 @@ Public Class logins_createtopsecretkey_aspx
     ''' timer. A control not listed here does a full postback.
     ''' </summary>
     Private Sub __BuildControlAjaxSettings(ByVal settings As Telerik.Web.UI.AjaxSettingsCollection)
-        Dim loginSetting As Telerik.Web.UI.AjaxSetting = Me.__BuildControlLoginButtonAjaxSetting()
-        settings.Add(loginSetting)
-        Dim generateSetting As Telerik.Web.UI.AjaxSetting = Me.__BuildControlGenerateAjaxSetting()
-        settings.Add(generateSetting)
-        Dim typeSetting As Telerik.Web.UI.AjaxSetting = Me.__BuildControlTypeAjaxSetting()
-        settings.Add(typeSetting)
-        Dim timerSetting As Telerik.Web.UI.AjaxSetting = Me.__BuildControlTimerAjaxSetting()
-        settings.Add(timerSetting)
+        settings.Add(Me.__BuildControlLoginButtonAjaxSetting())
+        settings.Add(Me.__BuildControlGenerateAjaxSetting())
+        settings.Add(Me.__BuildControlTypeAjaxSetting())
+        settings.Add(Me.__BuildControlTimerAjaxSetting())
     End Sub
 
     Private Function __BuildControlRadAjaxManager1() As Telerik.Web.UI.RadAjaxManager
@@ -486,12 +471,9 @@ Public Class logins_createtopsecretkey_aspx
     End Function
 
     Private Sub __BuildControlOTPTypeItems(ByVal items As Telerik.Web.UI.RadComboBoxItemCollection)
-        Dim timeBased As Telerik.Web.UI.RadComboBoxItem = Me.__BuildControlTimeBasedItem()
-        items.Add(timeBased)
-        Dim counterBased As Telerik.Web.UI.RadComboBoxItem = Me.__BuildControlCounterBasedItem()
-        items.Add(counterBased)
-        Dim authenticator As Telerik.Web.UI.RadComboBoxItem = Me.__BuildControlAuthenticatorItem()
-        items.Add(authenticator)
+        items.Add(Me.__BuildControlTimeBasedItem())
+        items.Add(Me.__BuildControlCounterBasedItem())
+        items.Add(Me.__BuildControlAuthenticatorItem())
     End Sub
 
     Private Function __BuildControlOTPType() As Telerik.Web.UI.RadComboBox
