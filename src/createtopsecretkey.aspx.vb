@@ -196,21 +196,21 @@ Partial Public Class logins_createtopsecretkey
 
     Sub TOTPAuthentication()
 
-        Dim intTimeStep As Integer
+        Dim intMaxClockDrift As Integer
         Dim strMessage As String
         Dim blnLoginOK As Boolean
 
         strMessage = ""
         blnLoginOK = False
 
-        intTimeStep = Session("TOTPMaxClockDrift")
+        intMaxClockDrift = Session("TOTPMaxClockDrift")
 
         Dim intAllowedClockDrift As Integer = Session("TOTPClockDrift")
 
         Dim intUserTimeStep As Integer
         intUserTimeStep = TOTPTimeStep.Text
 
-        For i As Integer = (0 + intAllowedClockDrift) To (intTimeStep + intAllowedClockDrift)
+        For i As Integer = (0 + intAllowedClockDrift) To (intMaxClockDrift + intAllowedClockDrift)
 
             Dim blnPasswordValid As Boolean = TOTPPasswordValid(intUserTimeStep, (i * 60))
 
@@ -283,9 +283,9 @@ Partial Public Class logins_createtopsecretkey
 
         Dim strDate As String = ""
 
-        Dim otp As OathNet.Key = New Key(strSecret)
+        Dim key As OathNet.Key = New Key(strSecret)
         Dim intOTPSize As Integer = 6
-        Dim totp As OathNet.TimeBasedOtpGenerator = New TimeBasedOtpGenerator(otp, intOTPSize)
+        Dim totp As OathNet.TimeBasedOtpGenerator = New TimeBasedOtpGenerator(key, intOTPSize)
 
         ' allow 1 window of extra time to allow for client and server clocks to be non-synchronized 
         Dim intAllowGraceWindow As Integer
