@@ -274,14 +274,8 @@ Partial Public Class logins_createtopsecretkey
 
         Dim intWindow As Integer
         Dim datCurrentTime As DateTime
-        Dim intDrift As Long
 
-        Dim blnPasswordOK As Boolean = False
         Dim blnFoundOTP As Boolean = False
-        Dim intLoop As Integer = 0
-        Dim intLoop2 As Integer = 0
-
-        Dim strDate As String = ""
 
         Dim key As OathNet.Key = New Key(strSecret)
         Dim intOTPSize As Integer = 6
@@ -290,8 +284,6 @@ Partial Public Class logins_createtopsecretkey
         ' allow 1 window of extra time to allow for client and server clocks to be non-synchronized 
         Dim intAllowGraceWindow As Integer
         intAllowGraceWindow = 60
-
-        intDrift = TimeStep - intAllowGraceWindow - ClockDrift
 
         ' data for the OTP calc is normally just unix epoc time but with optional ClockDrift
         datCurrentTime = Common.GetCurrentDateTime()
@@ -328,8 +320,6 @@ Partial Public Class logins_createtopsecretkey
         Dim strEnteredOTP As String = OneTimePassword.Text
 
         Dim blnFoundOTP As Boolean = False
-        Dim intLoop As Integer = 0
-        Dim intLoop2 As Integer = 0
         Dim CurrentOTP As String = ""
 
         Dim key As OathNet.Key = New Key(strSecret)
