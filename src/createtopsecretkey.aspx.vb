@@ -113,15 +113,14 @@ Partial Public Class logins_createtopsecretkey
 
         If blnCanContinue Then
 
-            If OTPType.SelectedValue.ToString() = "0" Or OTPType.SelectedValue.ToString() = "2" Then
+            If OTPType.SelectedValue = "0" Or OTPType.SelectedValue = "2" Then
                 TOTPAuthentication()
             Else
                 HOTPAuthentication()
             End If
 
             ' Next line needed for Modal Dialog position
-            Dim script As String = "RepositionDiv();"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "MyJavaScript", script.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "MyJavaScript", "RepositionDiv();", True)
         End If
     End Sub
 
@@ -169,8 +168,7 @@ Partial Public Class logins_createtopsecretkey
         QRCodeDiv.Visible = True
 
         ' Next line needed for Modal Dialog position
-        Dim script2 As String = "RepositionDiv();"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "MyJavaScript", script2.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "MyJavaScript", "RepositionDiv();", True)
 
     End Sub
 
