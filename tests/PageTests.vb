@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Each test drives the running site (the README's start command) over HTTP on a data file made
-''' anew from the schema. One test a job of the design notes, then the rules those jobs rest on.
+''' anew from the schema. One test for each thing the page does, then the rules those rest on.
 ''' </summary>
 Public Class PageTests
     Private Const Key As String = "JBSWY3DPEHPK3PXP"
